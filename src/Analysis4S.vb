@@ -168,6 +168,86 @@ Public Class Analysis4S
 			Throw New SyvozaException("Erreur de création du fichier Excel: " & _fileName, ex)
 		End Try
 	End Sub
+
+	''' <summary>
+	''' Builds the 4S workbook of the articles given, for the stores, period and filters of defs,
+	''' saves it and returns its name.
+	''' </summary>
+	Public Function Process(artIds As List(Of Long)) As String
+		_idMagList = defs.MagList.Select(Function(m) m.ID).ToList
+		' The four weeks end on the end date and start on the Monday three weeks before its week's.
+		dateFin4Sem = defs.AnalysisEndDate
+		dateDebut4Sem = defs.StartOfWeek(defs.AnalysisEndDate, DayOfWeek.Monday).AddDays(-21)
+		Dim idDepot As Integer = Syvoza.slCommun.defs.gIdDepot
+		Dim artInfoDict As New Dictionary(Of Long, artInfo)
+		Using db As New dcSolrenexDataContext(Syvoza.slConnect.defs.gDBConfigMgr.cxString)
+			For i = 0 To artIds.Count - 1 Step _searchBlockCount
+				Dim artList As List(Of Long) = artIds.Skip(i).Take(_searchBlockCount).ToList
+				Dim infos = From a In db.Article
+							Join m In db.Model On a.idMod Equals m.id
+							Join f In db.FournMag On m.idFourn Equals f.id
+							Join c In db.Categorie On m.idCat Equals c.id
+							Join sc In db.SousCategorie On m.idSCat Equals sc.id
+							Where artList.Contains(a.id)
+							Select New artInfo With {.IdArt = a.id, .imageFile = m.image, .EAN = a.ean, .fourn = f.raison_sociale,
+								.IdFourn = m.idFourn, .model = m.nom, .idMod = m.id, .categ = c.nom, .IdCat = m.idCat, .sCat = sc.nom,
+								.IdScat = m.idSCat, .psm = m.PS_Model, .psa = a.PS_Article, .dernierPA = a.dernierPA}
+				For Each item In infos
+					artInfoDict.Add(item.IdArt, item)
+				Next
+
+				Dim ventes4S = From sv In db.StatVente
+							   Where artList.Contains(sv.idArt) AndAlso _idMagList.Contains(sv.idMag) AndAlso
+								   sv.date >= dateDebut4Sem AndAlso sv.date <= dateFin4Sem
+							   Select New VenteResult With {.idArt = sv.idArt, .dte = sv.date, .qtt = sv.quantite, .pv = sv.montant}
+				For Each v In ventes4S.ToList
+					Dim week As Integer = (v.dte - dateDebut4Sem).Days \ 7
+					artInfoDict(v.idArt).SxQtt(week) += v.qtt
+					artInfoDict(v.idArt).SxPV(week) += v.pv
+				Next
+
+				Dim ventesPeriode = From sv In db.StatVente
+									Where artList.Contains(sv.idArt) AndAlso _idMagList.Contains(sv.idMag) AndAlso
+										sv.date >= defs.AnalysisStartDate AndAlso sv.date <= defs.AnalysisEndDate
+									Group By sv.idArt Into qtt = Sum(sv.quantite), montant = Sum(sv.montant)
+				For Each item In ventesPeriode.ToList
+					artInfoDict(item.idArt).qttVenduePeriode = item.qtt
+					artInfoDict(item.idArt).montantVentePeriode = item.montant
+				Next
+
+				' Entries are positive purchases, in the chosen stores and in the depot.
+				Dim entreesMag = From sa In db.StatAchats
+								 Where artList.Contains(sa.idArt) AndAlso sa.quantite > 0 AndAlso _idMagList.Contains(sa.idMag)
+								 Group By sa.idArt Into premiere = Min(sa.date), derniere = Max(sa.date)
+				For Each item In entreesMag.ToList
+					artInfoDict(item.idArt).premiereDateEntreeMagasin = item.premiere
+					artInfoDict(item.idArt).dernierAchatMag = item.derniere
+				Next
+				Dim entreesEntrepot = From sa In db.StatAchats
+									  Where artList.Contains(sa.idArt) AndAlso sa.quantite > 0 AndAlso sa.idMag = idDepot
+									  Group By sa.idArt Into derniere = Max(sa.date)
+				For Each item In entreesEntrepot.ToList
+					artInfoDict(item.idArt).dernierAchatEntrepot = item.derniere
+				Next
+
+				AppendDataToList(artInfoDict, artList, db)
+			Next
+		End Using
+
+		PrepareHeader()
+		Dim lArt As List(Of artInfo) = artInfoDict.Values.ToList
+		For Each item In lArt
+			item.qttVendue4DerniereSem = item.SxQtt.Sum
+			item.montantVente4DerniereSem = item.SxPV.Sum
+		Next
+		lArt.Sort(AddressOf CompareArtInfo)
+		For Each item In lArt
+			AddDataRow(item)
+		Next
+		AddTotalRow()
+		xlBook.Save(_fileName)
+		Return _fileName
+	End Function
 #End Region
 
 #Region "Private methods"
@@ -273,7 +353,7 @@ Public Class Analysis4S
 		Next
 
 		' If an article has several depot rows, the last one read wins.
-		Dim phyEntrepot = From s In db.StockMag Where artList.Contains(s.idArt) AndAlso s.idMag = defs.gIdDepot
+		Dim phyEntrepot = From s In db.StockMag Where artList.Contains(s.idArt) AndAlso s.idMag = Syvoza.slCommun.defs.gIdDepot
 		Dim sg4 = (From s In phyEntrepot Select s.idArt, s.quantite).ToList
 		For Each item In sg4
 			artInfoDict(item.idArt).stockEntrepot = item.quantite
@@ -287,7 +367,7 @@ Public Class Analysis4S
 									   Join c In db.Commande On lc.idCom Equals c.id
 									   Join f In db.FournMag On c.idFourn Equals f.id
 									   Where artList.Contains(lc.idArt) AndAlso
-										   c.idMag = defs.gIdDepot AndAlso
+										   c.idMag = Syvoza.slCommun.defs.gIdDepot AndAlso
 										   f.type = 1 AndAlso
 										   lc.quantiteRest <> 0
 
@@ -329,7 +409,7 @@ Public Class Analysis4S
 												  Join f In db.FournMag On c.idFourn Equals f.id
 												  Where artList.Contains(lc.idArt) AndAlso
 													  _idMagList.Contains(c.idMag) AndAlso
-													  c.idFourn = defs.gIdDepot AndAlso
+													  c.idFourn = Syvoza.slCommun.defs.gIdDepot AndAlso
 													  lc.quantiteRest <> 0
 		Dim c8 = From x In commTransfertMagasinEnCoursEntrepot
 				 Group By idArt = x.lc.idArt Into Group
@@ -390,7 +470,7 @@ Public Class Analysis4S
 				' The row number is replaced as plain text, so every occurrence of those
 				' digits in the formula changes, including inside other references or
 				' constants.
-				sheet(_lastRow, colIdx).Formula = sheet(_modelRow, colIdx).Formula.Replace(_modelRow + 1, _lastRow)
+				sheet(_lastRow, colIdx).Formula = sheet(_modelRow, colIdx).Formula.Replace(_modelRow + 1, _lastRow + 1)
 			End If
 			sheet(_lastRow, colIdx).Style = sheet(_modelRow, colIdx).Style
 			sheet.Rows(_lastRow).Height = sheet.Rows(_modelRow).Height

@@ -96,6 +96,69 @@ Public Class ExtractReassort
         End Try
     End Sub
 
+    Public Shared Sub Start()
+        Using dlg As New frmExtractParams
+            If dlg.ShowDialog() <> DialogResult.OK Then Return
+        End Using
+        Dim fileName As String = New ExtractReassort().Extract()
+        If SyvozaMessage.Show($"Le fichier {fileName} a été généré", "Voulez-vous l'ouvrir ?", "Extraction réassort", SyvozaMessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+            Process.Start(fileName)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Writes one row per store and article stocked there, for the stores, suppliers, category and
+    ''' sub-category of defs, saves the workbook and returns its name.
+    ''' </summary>
+    Public Function Extract() As String
+        _idMagList = MagList.Select(Function(m) m.ID).ToList
+        _strCaissesSansStats = String.Join(", ", Helper.GetCaissesSansStats(_idMagList))
+        Using db As New dcSolrenexDataContext(Syvoza.slConnect.defs.gDBConfigMgr.cxString)
+            _idFournList = Helper.GetFournIds(db)
+            Dim lArt = (From s In db.StockMag
+                        Join a In db.Article On s.idArt Equals a.id
+                        Join m In db.Model On a.idMod Equals m.id
+                        Join f In db.FournMag On m.idFourn Equals f.id
+                        Join mg In db.FournMag On s.idMag Equals mg.id
+                        Join c In db.Categorie On m.idCat Equals c.id
+                        Join sc In db.SousCategorie On m.idSCat Equals sc.id
+                        Where _idMagList.Contains(s.idMag) AndAlso _idFournList.Contains(m.idFourn) AndAlso
+                            (CatFilter.ID = -1 OrElse m.idCat = CatFilter.ID) AndAlso (SCatFilter.ID = -1 OrElse m.idSCat = SCatFilter.ID)
+                        Order By mg.initiales, a.id
+                        Select New artInfo With {.IdArt = a.id, .idMag = s.idMag, .codeMag = mg.initiales, .nomMag = mg.raison_sociale,
+                            .EAN = a.ean, .fourn = f.raison_sociale, .model = m.nom, .categ = c.nom, .sCat = sc.nom, .stockMag = s.quantite,
+                            .IdFourn = m.idFourn, .IdCat = m.idCat, .IdScat = m.idSCat}).ToList
+            Dim stockEntrepot = (From s In db.StockMag Where s.idMag = gIdDepot).ToDictionary(Function(s) s.idArt, Function(s) s.quantite)
+            Dim ventes = (From sv In db.StatVente
+                          Where _idMagList.Contains(sv.idMag) AndAlso sv.date >= AnalysisStartDate AndAlso sv.date <= AnalysisEndDate
+                          Group By sv.idArt, sv.idMag Into qtt = Sum(sv.quantite)
+                          Select New vteInfo With {.IdArt = idArt, .idMag = idMag, .ventesMag = qtt}).ToDictionary(Function(v) $"{v.IdArt}/{v.idMag}")
+            ' Quantity still to deliver on the store's orders, and the first delivery date expected.
+            Dim commandes = (From lc In db.LigneComs
+                             Join c In db.Commande On lc.idCom Equals c.id
+                             Where _idMagList.Contains(c.idMag) AndAlso lc.quantiteRest <> 0
+                             Group By lc.idArt, c.idMag Into qtt = Sum(lc.quantiteRest), dateLiv = Min(c.dateLiv)
+                             Select idArt, idMag, qtt, dateLiv).ToDictionary(Function(x) $"{x.idArt}/{x.idMag}")
+
+            PrepareHeader()
+            For Each item In lArt
+                Dim key As String = $"{item.IdArt}/{item.idMag}"
+                Dim qttEntrepot As Decimal = If(stockEntrepot.ContainsKey(item.IdArt), stockEntrepot(item.IdArt), 0)
+                Dim qttVte As Decimal = If(ventes.ContainsKey(key), ventes(key).ventesMag, 0)
+                If ExcludeStockEntrepot0 AndAlso qttEntrepot = 0 Then Continue For
+                If ExcludeVentes0 AndAlso qttVte = 0 Then Continue For
+                If commandes.ContainsKey(key) Then
+                    AddDataRow(item, CInt(qttEntrepot), qttVte, commandes(key).qtt, $"{commandes(key).dateLiv:d}")
+                Else
+                    AddDataRow(item, CInt(qttEntrepot), qttVte, 0, "")
+                End If
+            Next
+        End Using
+        CleanSheets()
+        xlBook.Save(_fileName)
+        Return _fileName
+    End Function
+
     Private Sub PrepareHeader()
 
         ' Each call moves to the next sheet of the template; the first call uses sheet 0.
@@ -153,9 +216,9 @@ Public Class ExtractReassort
         ' copie des formules et style du dernier enregistrement existant
         For iCol = 0 To currentSheet.Columns.Count - 1
             If Not _dataColList.Contains(iCol) Then
-                ' Replaces the model row's 1-based row number, as text, with _lastRow.
+                ' Replaces the model row's 1-based row number, as text, with this row's.
                 currentSheet(_lastRow, iCol).Formula = _
-                        currentSheet(_modelRow, iCol).Formula.Replace(CStr(_modelRow + 1), CStr(_lastRow))
+                        currentSheet(_modelRow, iCol).Formula.Replace(CStr(_modelRow + 1), CStr(_lastRow + 1))
             End If
             currentSheet(_lastRow, iCol).Style = currentSheet(_modelRow, iCol).Style
             currentSheet.Rows(_lastRow).Height = currentSheet.Rows(_modelRow).Height

@@ -95,6 +95,67 @@ Public Class ExtractReassortDates
         End Try
     End Sub
 
+    Public Shared Sub Start()
+        Using dlg As New frmExtractParams
+            If dlg.ShowDialog() <> DialogResult.OK Then Return
+        End Using
+        Dim fileName As String = New ExtractReassortDates().Extract()
+        If SyvozaMessage.Show($"Le fichier {fileName} a été généré", "Voulez-vous l'ouvrir ?", "Extraction dates réassort", SyvozaMessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+            Process.Start(fileName)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Writes one row per store and article stocked there, for the stores, suppliers, category and
+    ''' sub-category of defs, with the last purchase dates, saves the workbook and returns its name.
+    ''' </summary>
+    Public Function Extract() As String
+        _idMagList = MagList.Select(Function(m) m.ID).ToList
+        _strCaissesSansStats = String.Join(", ", Helper.GetCaissesSansStats(_idMagList))
+        Using db As New dcSolrenexDataContext(Syvoza.slConnect.defs.gDBConfigMgr.cxString)
+            _idFournList = Helper.GetFournIds(db)
+            Dim lArt = (From s In db.StockMag
+                        Join a In db.Article On s.idArt Equals a.id
+                        Join m In db.Model On a.idMod Equals m.id
+                        Join f In db.FournMag On m.idFourn Equals f.id
+                        Join mg In db.FournMag On s.idMag Equals mg.id
+                        Join c In db.Categorie On m.idCat Equals c.id
+                        Join sc In db.SousCategorie On m.idSCat Equals sc.id
+                        Where _idMagList.Contains(s.idMag) AndAlso _idFournList.Contains(m.idFourn) AndAlso
+                            (CatFilter.ID = -1 OrElse m.idCat = CatFilter.ID) AndAlso (SCatFilter.ID = -1 OrElse m.idSCat = SCatFilter.ID)
+                        Order By mg.initiales, a.id
+                        Select New artInfo With {.IdArt = a.id, .idMag = s.idMag, .codeMag = mg.initiales, .nomMag = mg.raison_sociale,
+                            .EAN = a.ean, .fourn = f.raison_sociale, .model = m.nom, .categ = c.nom, .sCat = sc.nom, .stockMag = s.quantite,
+                            .IdFourn = m.idFourn, .IdCat = m.idCat, .IdScat = m.idSCat}).ToList
+            Dim idDepot As Integer = Syvoza.slCommun.defs.gIdDepot
+            ' Last positive purchase of each article in each store and in the depot.
+            Dim achats = (From sa In db.StatAchats
+                          Where (_idMagList.Contains(sa.idMag) OrElse sa.idMag = idDepot) AndAlso sa.quantite > 0
+                          Group By sa.idArt, sa.idMag Into dte = Max(sa.date)
+                          Select New achInfo With {.IdArt = idArt, .idMag = idMag, .dateDernierAchatMag = dte}).ToDictionary(Function(x) $"{x.IdArt}/{x.idMag}")
+            Dim stockEntrepot = (From s In db.StockMag Where s.idMag = idDepot).ToDictionary(Function(s) s.idArt, Function(s) s.quantite)
+            Dim ventes = (From sv In db.StatVente
+                          Where _idMagList.Contains(sv.idMag) AndAlso sv.date >= AnalysisStartDate AndAlso sv.date <= AnalysisEndDate
+                          Group By sv.idArt, sv.idMag Into qtt = Sum(sv.quantite)
+                          Select idArt, idMag, qtt).ToDictionary(Function(v) $"{v.idArt}/{v.idMag}", Function(v) v.qtt)
+
+            PrepareHeader()
+            For Each item In lArt
+                If ExcludeStockEntrepot0 AndAlso (Not stockEntrepot.ContainsKey(item.IdArt) OrElse stockEntrepot(item.IdArt) = 0) Then Continue For
+                If ExcludeVentes0 AndAlso (Not ventes.ContainsKey($"{item.IdArt}/{item.idMag}") OrElse ventes($"{item.IdArt}/{item.idMag}") = 0) Then Continue For
+                Dim achatMag As achInfo = Nothing
+                Dim achatEntrepot As achInfo = Nothing
+                achats.TryGetValue($"{item.IdArt}/{item.idMag}", achatMag)
+                achats.TryGetValue($"{item.IdArt}/{idDepot}", achatEntrepot)
+                AddDataRow(item, $"{achatMag?.dateDernierAchatMag:d}", $"{achatEntrepot?.dateDernierAchatMag:d}")
+            Next
+        End Using
+        ' The model row is removed once every row has taken its formulas and styles.
+        sheet.Rows.Remove(sheet.Rows(_modelRow))
+        xlBook.Save(_fileName)
+        Return _fileName
+    End Function
+
     Private Sub PrepareHeader()
         sheet(2, 2).Value = $"{AnalysisStartDate:d} - {AnalysisEndDate:d}"
         ' Aggregate has no seed, so an empty MagList throws instead of writing an empty cell.
@@ -134,7 +195,7 @@ Public Class ExtractReassortDates
             If Not _dataColList.Contains(c) Then
                 ' _modelRow + 1 is the template row's 1-based Excel number. It is replaced as text
                 ' in the copied formula.
-                sheet(_lastRow, c).Formula = sheet(_modelRow, c).Formula.Replace(_modelRow + 1, _lastRow)
+                sheet(_lastRow, c).Formula = sheet(_modelRow, c).Formula.Replace(_modelRow + 1, _lastRow + 1)
 
             End If
             sheet(_lastRow, c).Style = sheet(_modelRow, c).Style

@@ -33,6 +33,20 @@ Class Helper
 
     End Function
 
+    ''' <summary>
+    ''' Ids of the suppliers (FournMag type 1) that an extraction covers: those whose name starts
+    ''' with "!" when FournStartExclam, else the one of FournFilter, else all.
+    ''' </summary>
+    Friend Shared Function GetFournIds(db As dcSolrenexDataContext) As List(Of Integer)
+        Dim fourns = db.FournMag.Where(Function(f) f.type = 1)
+        If FournStartExclam Then
+            fourns = fourns.Where(Function(f) f.raison_sociale.StartsWith("!"))
+        ElseIf FournFilter.ID <> -1 Then
+            fourns = fourns.Where(Function(f) f.id = FournFilter.ID)
+        End If
+        Return fourns.Select(Function(f) f.id).ToList
+    End Function
+
     Public Shared Function ExcelColNumberFromName(ByVal colName As String) As Integer
 
         Dim num As Double = 0
