@@ -12,6 +12,17 @@ Public MustInherit Class TestBase
     Protected Shared ReadOnly Cx As String = Syvoza.slConnect.defs.gDBConfigMgr.cxString
     Protected ReadOnly WorkDir As String = Path.Combine(Path.GetTempPath(), "solrenex-tests", Guid.NewGuid().ToString("N"))
 
+    ''' <summary>
+    ''' Under the test host the program's folder (Application.StartupPath) is the host's, so the
+    ''' templates and the Data folder are put there, as the install puts them beside the program.
+    ''' </summary>
+    Shared Sub New()
+        For Each template In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.xlsx")
+            File.Copy(template, Path.Combine(Application.StartupPath, Path.GetFileName(template)), True)
+        Next
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Data"))
+    End Sub
+
     Protected Sub New()
         Directory.CreateDirectory(WorkDir)
         For Each table In Query("SELECT table_name FROM information_schema.tables WHERE table_schema = 'dbo'")
