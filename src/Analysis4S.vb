@@ -597,8 +597,8 @@ Public Class Analysis4S
 		Dim vStyle As New XLStyle(xlBook) With {.Format = "#,##0.00\ ""€"";[Red]\-#,##0.00\ ""€"""}
 		' INDIRECT with FALSE reads R1C1 text. A reference with no column number points at the
 		' formula's own column, so the same text works in each store column. A zero sum is
-		' shown as empty text.
-		Dim sumOfCol As String = $"IF(SUM(INDIRECT(""L{_modelRow + 1}C"",FALSE):INDIRECT(""L{_lastRow - 2}C"",FALSE))<>0,SUM(INDIRECT(""L{_modelRow + 1}C"",FALSE):INDIRECT(""L{_lastRow - 2}C"",FALSE)),"""")"
+		' shown as empty text. Its rows are 1-based: the data runs from _modelRow + 2 to _lastRow - 1.
+		Dim sumOfCol As String = $"IF(SUM(INDIRECT(""L{_modelRow + 2}C"",FALSE):INDIRECT(""L{_lastRow - 1}C"",FALSE))<>0,SUM(INDIRECT(""L{_modelRow + 2}C"",FALSE):INDIRECT(""L{_lastRow - 1}C"",FALSE)),"""")"
 		sheet(_lastRow, colDef.vide5).Value = "TOTAUX"
 		For Each mag In defs.MagList
 			sheet(_lastRow, _magCols(mag.ID) + 3).Formula = sumOfCol
