@@ -40,13 +40,20 @@ Public Class HostWindow
                 jobType.GetMethod(entry, BindingFlags.Public Or BindingFlags.Static).Invoke(Nothing, Nothing)
             End If
         Catch ex As TargetInvocationException
-            MessageBox.Show(ex.InnerException.ToString(), typeName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            ShowError(ex.InnerException, typeName)
         End Try
+    End Sub
+
+    Private Shared Sub ShowError(ex As Exception, title As String)
+        MessageBox.Show(ex.ToString(), title, MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 
     <STAThread>
     Public Shared Sub Main()
         Syvoza.slCommun.defs.gIdDepot = CInt(ConfigurationManager.AppSettings("IdDepot"))
+        ' As the host does, an error in a window of the extension is shown and the program goes on.
+        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
+        AddHandler Application.ThreadException, Sub(sender, e) ShowError(e.Exception, "Syvoza")
         Application.EnableVisualStyles()
         Application.Run(New HostWindow())
     End Sub

@@ -12,8 +12,8 @@ Namespace Syvoza.slTools
     End Enum
 
     Public Class SyvozaMessage
-        Public Shared Function Show(title As String, text As String) As DialogResult
-            Return Show(title, text, "", SyvozaMessageBoxButtons.OK, MessageBoxIcon.Information)
+        Public Shared Function Show(text As String, caption As String) As DialogResult
+            Return Show(text, "", caption, SyvozaMessageBoxButtons.OK, MessageBoxIcon.Information)
         End Function
 
         Public Shared Function Show(title As String, text As String, caption As String) As DialogResult
@@ -214,11 +214,12 @@ Namespace Syvoza.slTools
         End Function
 
         Private Function AskInDialog(prompt As String, input As Control) As Boolean
-            Using dialog As New Form With {.Text = prompt, .Size = New Size(360, 140), .StartPosition = FormStartPosition.CenterScreen}
-                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(10, 50)}
-                Dim cancel As New Button With {.Text = "Annuler", .DialogResult = DialogResult.Cancel, .Location = New Point(100, 50)}
-                input.Location = New Point(10, 15)
-                dialog.Controls.AddRange({input, ok, cancel})
+            Using dialog As New Form With {.Text = prompt, .Size = New Size(360, 150), .StartPosition = FormStartPosition.CenterScreen}
+                Dim label As New Label With {.Text = prompt, .AutoSize = True, .Location = New Point(10, 8)}
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(10, 65)}
+                Dim cancel As New Button With {.Text = "Annuler", .DialogResult = DialogResult.Cancel, .Location = New Point(100, 65)}
+                input.Location = New Point(10, 30)
+                dialog.Controls.AddRange({label, input, ok, cancel})
                 dialog.AcceptButton = ok
                 dialog.CancelButton = cancel
                 Return dialog.ShowDialog() = DialogResult.OK
