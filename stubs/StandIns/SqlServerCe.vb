@@ -245,7 +245,7 @@ Namespace System.Data.SqlServerCe
         ''' OUTER APPLY (SELECT agg AS [value] ...) AS [tN] -> that subquery in place of [tN].[value];
         ''' CONVERT(type, x) -> CAST(x AS MariaDB type); LEN(x) -> CHAR_LENGTH(RTRIM(x)); SELECT TOP (n) ... -> ... LIMIT n.
         ''' </summary>
-        Public Shared Function ToMariaDb(sql As String) As String
+        Private Shared Function ToMariaDb(sql As String) As String
             sql = InlineOuterApply(sql)
             ' Right to left, so the call found has none inside it. LEN ignores trailing blanks.
             Dim m = Regex.Match(sql, "\b(LEN|CONVERT)\(", RegexOptions.RightToLeft)
