@@ -331,10 +331,17 @@ Namespace Syvoza.slCommun
     End Module
 
     Public Class myConfig
-        ''' <summary>Rank of each category, the Categorie rows taken in id order.</summary>
+        Private Shared _ids As New List(Of Integer)
+
+        ''' <summary>
+        ''' Rank of each category, the Categorie rows taken in id order. The ids are read once and read
+        ''' again only for a category not among them, since a sort asks for a rank at each comparison.
+        ''' </summary>
         Public Shared Function categOrder(idCat As Integer) As Integer
-            Dim ids = Db.Query("SELECT id FROM Categorie ORDER BY id").Select(Function(r) Convert.ToInt32(r(0))).ToList()
-            Return ids.IndexOf(idCat)
+            If Not _ids.Contains(idCat) Then
+                _ids = Db.Query("SELECT id FROM Categorie ORDER BY id").Select(Function(r) Convert.ToInt32(r(0))).ToList()
+            End If
+            Return _ids.IndexOf(idCat)
         End Function
     End Class
 
