@@ -151,7 +151,6 @@ Partial Class frmExtractParams
         '
         'cmdOK
         '
-        Me.cmdOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.cmdOK.Location = New System.Drawing.Point(374, 280)
         Me.cmdOK.Size = New System.Drawing.Size(75, 25)
         Me.cmdOK.Text = "OK"

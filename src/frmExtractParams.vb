@@ -42,7 +42,6 @@ Public Class frmExtractParams
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         If clbMag.CheckedItems.Count = 0 Then
             Syvoza.slTools.SyvozaMessage.Show("Choisissez au moins un magasin", "Paramètres de l'extraction")
-            DialogResult = DialogResult.None
             Return
         End If
         MagList = clbMag.CheckedItems.Cast(Of ListItem).ToList
@@ -57,5 +56,6 @@ Public Class frmExtractParams
         ExcludeVentes0 = chkVentes0.Checked
         maxSemStock = If(numMaxSemStock.Value = 0, Integer.MaxValue, CInt(numMaxSemStock.Value))
         minStock = CInt(numMinStock.Value)
+        DialogResult = DialogResult.OK
     End Sub
 End Class

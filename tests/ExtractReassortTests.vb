@@ -51,6 +51,33 @@ Public Class ExtractReassortTests
         Assert.Equal(1, sheets)
     End Sub
 
+    ''' <summary>OK with no store checked is refused; at the next idle time the dialog is still open for a store.</summary>
+    <Fact>
+    Public Sub StartKeepsTheParametersOpenUntilAStoreIsChecked()
+        Dim messages As New List(Of String)
+        Dim clicks As Integer
+        Dim drive As EventHandler = Sub()
+                                        Dim dlg = Application.OpenForms.OfType(Of frmExtractParams).FirstOrDefault
+                                        If dlg Is Nothing OrElse Not dlg.Visible Then Return
+                                        Dim stores = dlg.Controls.OfType(Of CheckedListBox).Single
+                                        For i = 0 To stores.Items.Count - 1
+                                            stores.SetItemChecked(i, clicks > 0 AndAlso i = 1)
+                                        Next
+                                        clicks += 1
+                                        dlg.AcceptButton.PerformClick()
+                                    End Sub
+        AddHandler Application.Idle, drive
+        Answer(Keep(messages), Keep(messages, DialogResult.No))
+        Try
+            ExtractReassort.Start()
+        Finally
+            RemoveHandler Application.Idle, drive
+        End Try
+        Assert.Equal("Choisissez au moins un magasin", messages(0))
+        Assert.StartsWith("Le fichier ", messages(1))
+        Assert.Equal({"MB"}, extSolreNex.defs.MagList.Select(Function(m) m.Value))
+    End Sub
+
     <Fact>
     Public Sub SupplierFilterThenNoSalesFilterDropTheirRows()
         Dim header As String = Nothing, sheets As Integer

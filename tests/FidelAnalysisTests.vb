@@ -26,7 +26,7 @@ Public Class FidelAnalysisTests
         Sql("INSERT INTO CarteFidel (idMag, dateCreation, email, mobile, cp, isMailOptOut, isOptOut, moisNaiss) VALUES " &
             "(1, '2026-06-10 10:00', 'a@example.org', '0612345678', '75001', 0, 0, 3), (1, '2026-06-30 15:00', ' ', '', '', 0, 0, NULL), " &
             "(1, '2026-07-05 10:00', 'b@example.org', '', '', 0, 0, NULL), (2, '2026-05-31 10:00', 'c@example.org', '', '', 0, 0, NULL)")
-        Assert.Equal({Header, "Magasin B;2;2;1;0;0;0;0;0;0;0;0;0", "Magasin A;4;2;0.5;2;1;1;100;1;1;1;1;1"}, Run())
+        Assert.Equal({Header, "Magasin B;2;2;1;0;0;0;0;0;0;0;0;0", "Magasin A;4;2;0,5;2;1;1;100;1;1;1;1;1"}, Run())
     End Sub
 
     <Fact>

@@ -17,9 +17,9 @@ Public Class ImportArticleTests
     Public Sub NewAndExistingSettingsAreWrittenAndUnknownArticleWarned()
         Dim messages As New List(Of String)
         Answer(WriteFile("reglages.csv", Header,
-                         "100;F;Art 100;3;x;;;6;C6;x;x;2026-02-01;2026-02-15",
+                         "100;F;Art 100;3;x;;;6;C6;x;x;01/02/2026;15/02/2026",
                          "999;F;Inconnu;1;;;;1;;;;;",
-                         "200;F;Art 200;;;x;;;C12; ;;2026-03-01;2026-03-05"),
+                         "200;F;Art 200;;;x;;;C12; ;;01/03/2026;05/03/2026"),
                Keep(messages))
         ImportArticle.Start()
 

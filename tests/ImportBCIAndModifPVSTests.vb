@@ -15,7 +15,7 @@ Public Class ImportBCIAndModifPVSTests
         Answer(WriteFile("BCI1.csv", "Article;Magasin;Quantité", "10;MA;2", "11;MB;3", "10;MB;1"), New Date(2026, 5, 2), Keep(messages))
         ImportBCI.Start()
 
-        Assert.Equal({"5|1|BCI1|10|2|4.25|12", "5|2|BCI1|11|3|9.5|30", "5|2|BCI1|10|1|4.25|12"},
+        Assert.Equal({"5|1|BCI1|10|2|4,25|12", "5|2|BCI1|11|3|9,5|30", "5|2|BCI1|10|1|4,25|12"},
                      Query("SELECT c.idMag, c.idFourn, c.numero, l.idArt, l.quantiteCom, l.prixAchat, l.prixVente FROM Commande c JOIN LigneCom l ON l.idCom = c.id ORDER BY l.id").
                          Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}|{r(3)}|{CDec(r(4)):0.##}|{CDec(r(5)):0.##}|{CDec(r(6)):0.##}"))
         Assert.Contains("2 bons de commande internes ont été créés", Assert.Single(messages))
@@ -47,7 +47,7 @@ Public Class ImportBCIAndModifPVSTests
         Dim messages As New List(Of String)
         Answer(WriteFile("taux.csv", "Article;Taux", "10;20%", "11;50%"), Keep(messages))
         ModifPVS.Start()
-        Assert.Equal({"1|10|8", "1|11|20", "1|12|", "2|10|8.8", "5|10|9.6", "5|11|15"}, PvSolde())
+        Assert.Equal({"1|10|8", "1|11|20", "1|12|", "2|10|8,8", "5|10|9,6", "5|11|15"}, PvSolde())
         Assert.Contains("Opération terminée avec succès", Assert.Single(messages))
     End Sub
 
@@ -56,7 +56,7 @@ Public Class ImportBCIAndModifPVSTests
         Dim messages As New List(Of String)
         Answer(WriteFile("taux.csv", "Article;Taux", "10;20%", "11", "12;10%"), Keep(messages), Keep(messages))
         ModifPVS.Start()
-        Assert.Equal({"1|10|8", "1|11|", "1|12|", "2|10|8.8", "5|10|9.6", "5|11|"}, PvSolde())
+        Assert.Equal({"1|10|8", "1|11|", "1|12|", "2|10|8,8", "5|10|9,6", "5|11|"}, PvSolde())
         Assert.Contains("Ligne 3: Erreur de format de fichier", messages(0))
     End Sub
 

@@ -20,7 +20,7 @@ Public Class ImportBCTests
         ImportBC.Start()
 
         Dim orders = Query("SELECT c.idMag, c.idFourn, c.numero, c.dateLiv, c.remise, l.idArt, l.quantiteCom, l.prixAchat, l.prixVente FROM Commande c JOIN LigneCom l ON l.idCom = c.id ORDER BY c.idFourn, c.idMag")
-        Assert.Equal({"1|3|BC42|10|2|4.5|10", "2|3|BC42|10|3|4.5|11", "1|4|BC42|11|1|7|20", "2|4|BC42|11|4|7|21"},
+        Assert.Equal({"1|3|BC42|10|2|4,5|10", "2|3|BC42|10|3|4,5|11", "1|4|BC42|11|1|7|20", "2|4|BC42|11|4|7|21"},
                      orders.Select(Function(r) $"{r(0)}|{r(1)}|{r(2)}|{r(5)}|{CDec(r(6)):0.##}|{CDec(r(7)):0.##}|{CDec(r(8)):0.##}"))
         Assert.All(orders, Sub(r) Assert.Equal(New Date(2026, 4, 1), r(3)))
         Assert.Equal(5D, CDec(orders(0)(4)))

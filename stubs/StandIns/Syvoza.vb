@@ -103,6 +103,10 @@ Namespace Syvoza.slTools
             Text = "Syvoza"
             Size = New Size(600, 400)
             Controls.Add(_lines)
+            Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+            Controls.Add(ok)
+            AcceptButton = ok
+            CancelButton = ok
         End Sub
 
         Public Sub AddLine(text As String, level As MessageLevel)
