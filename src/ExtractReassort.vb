@@ -169,7 +169,7 @@ Public Class ExtractReassort
         Catch e As Exception
             SyvozaMessage.Show($"impossible de recuperer la feuille {currentSheetId}",
                                "erreur interne")
-            Exit Sub
+            Throw
         End Try
 
         sheetList.Add(currentSheet)

@@ -9,7 +9,7 @@ Public Class FidelAnalysis
             Dim dateRange As New frmEnterDates
             dateRange.Text = "Période de vente"
             If dateRange.ShowDialog = DialogResult.OK Then
-                Dim filename As String = $"{Application.StartupPath}\Data\CreationFidelite_{Now:yyyyMMdd_hhmm}.csv"
+                Dim filename As String = $"{Application.StartupPath}\Data\CreationFidelite_{Now:yyyyMMdd_HHmm}.csv"
                 Using dc As New dcFidelAnalysisDataContext(Syvoza.slConnect.defs.gDBConfigMgr.cxString)
                     ' One row per ticket, so a store appears only if it has at least one ticket in
                     ' range. That keeps nbrVentes at 1 or more, so the divisions below never

@@ -145,6 +145,7 @@ Public Class ImportArticle
                 End If
 
             Catch ex As Exception
+                status.Hide()
                 Throw New cTools.SyvozaException("Erreur d'import des données", ex)
             End Try
 

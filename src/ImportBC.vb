@@ -251,10 +251,12 @@ Public Class ImportBC
                             IO.File.Delete(fichier)
                         Next
                     Next
+                    frmComm.Dispose()
 
                     frmStatus.Hide()
 
                 Catch ex As Exception
+                    frmStatus.Hide()
                     Throw New cTools.SyvozaException("Erreur de création des bons", ex)
                 End Try
 

@@ -33,7 +33,7 @@ Public Class ModifPVS
                         If sLine.Length <> 2 Then
                             oStatus.Hide()
                             slTools.SyvozaMessage.Show($"Ligne {iIndexLine}: Erreur de format de fichier", "")
-                            Exit Do
+                            Return
                         End If
                         Dim iArtId As Long = CLng(sLine(0))
                         ' The last character of the rate is dropped before parsing. For example,

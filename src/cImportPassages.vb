@@ -6,7 +6,7 @@ Public Class cImportPassages
 
     ''' <summary>
     ''' Shop id to name for suppliers of type 2, filled by Process and read by the helpers for their
-    ''' messages. Item throws KeyNotFoundException for a till whose shop is not in it.
+    ''' messages. Process skips a till whose shop is not in it.
     ''' </summary>
     Private Shared _magDict As Dictionary(Of Integer, String)
 
@@ -48,9 +48,9 @@ Public Class cImportPassages
                 Dim lColCaisses As List(Of Caisse) = (From c In lContext.Caisse Where c.date >= lsdStart And c.date < lsdEnd.AddDays(1)).ToList
                 For Each lCaisse In lColCaisses
 
-                    ' Without overwrite, a till that already has any passage row is skipped, even
-                    ' one imported only partly.
-                    If lOverWrite OrElse Not lContext.Passages.Any(Function(x) x.idCaisse = lCaisse.id) Then
+                    ' Only the tills of the shops read above are imported. Without overwrite, a
+                    ' till that already has any passage row is skipped, even one imported only partly.
+                    If _magDict.ContainsKey(lCaisse.idMag) AndAlso (lOverWrite OrElse Not lContext.Passages.Any(Function(x) x.idCaisse = lCaisse.id)) Then
                         Dim lMagName As String = _magDict.Item(lCaisse.idMag)
                         lstatus.Message = $"Passages de {lMagName} du {lCaisse.date:d}"
                         ' Lets the status window repaint while the loop holds the UI thread.
@@ -170,10 +170,6 @@ Public Class cImportPassages
                 ' Set only after the header skip, since ReadLine returns raw lines.
                 parser.Delimiters = {","}
                 Using lContext As New dcSolrenexDataContext(gDBConfigMgr.cxString)
-                    ' ExecuteCommand runs at once, outside SubmitChanges, so a parse error later
-                    ' in the file leaves the till with no rows.
-                    lContext.ExecuteCommand("delete from passage where idCaisse = {0}", aCaisse.id)
-
                     While Not parser.EndOfData
                         'Reading the contents of one record into an array
                         currentRow = parser.ReadFields()
@@ -197,6 +193,9 @@ Public Class cImportPassages
                         End If
                     End While
 
+                    ' ExecuteCommand runs at once, outside SubmitChanges, so the till's rows are
+                    ' deleted only once the whole file is read: a read error leaves them in place.
+                    lContext.ExecuteCommand("delete from passage where idCaisse = {0}", aCaisse.id)
                     lContext.SubmitChanges()
                 End Using
             End Using

@@ -57,7 +57,7 @@ Public Class ImportBCIAndModifPVSTests
         Answer(WriteFile("taux.csv", "Article;Taux", "10;20%", "11", "12;10%"), Keep(messages), Keep(messages))
         ModifPVS.Start()
         Assert.Equal({"1|10|8", "1|11|", "1|12|", "2|10|8,8", "5|10|9,6", "5|11|"}, PvSolde())
-        Assert.Contains("Ligne 3: Erreur de format de fichier", messages(0))
+        Assert.Contains("Ligne 3: Erreur de format de fichier", Assert.Single(messages))
     End Sub
 
     Private Shared Function PvSolde() As IEnumerable(Of String)

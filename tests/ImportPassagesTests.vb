@@ -11,7 +11,10 @@ Public Class ImportPassagesTests
     End Sub
 
     <Fact>
-    Public Sub ProcessStopsAtTheLicensedFtpAndWritesNothing()
+    Public Sub ProcessSkipsOtherShopsTillsAndStopsAtTheLicensedFtpWritingNothing()
+        ' A till of the depot, read first, is not one of the shops whose counters are imported.
+        Sql("INSERT INTO FournMag (id, type, raison_sociale, initiales) VALUES (5, 3, 'Dépôt', 'DEP')")
+        Sql("INSERT INTO Caisse (id, idMag, date, closed, fondCaisse, empreinte) VALUES (6, 5, '2026-06-09', 1, 0, '')")
         Dim report As New List(Of String)
         Answer(New Date() {New Date(2026, 6, 1), New Date(2026, 6, 30)}, DialogResult.Yes, Keep(report))
         cImportPassages.Process()
@@ -50,11 +53,12 @@ Public Class ImportPassagesTests
     End Sub
 
     <Fact>
-    Public Sub UnreadableCountGivesTheReadErrorAndNoRows()
-        Dim trace As String = Record("Date,Heure,Entrées,x", "10/06/2026,09:00:00,x,a")
+    Public Sub UnreadableCountGivesTheReadErrorAndKeepsTheStoredRows()
+        Assert.Null(Record("Date,Heure,Entrées,x", "10/06/2026,09:00:00,3,a"))
+        Dim trace As String = Record("Date,Heure,Entrées,x", "10/06/2026,10:00:00,4,a", "10/06/2026,11:00:00,x,a")
         Assert.StartsWith("Erreur lors de la lecture du fichier de passages", trace)
         Assert.EndsWith("pour Magasin A (1).", trace)
-        Assert.Empty(Passages())
-        Assert.Equal(0, Convert.ToInt32(Scalar("SELECT nbrPassage FROM StatMag")))
+        Assert.Equal({"7|09:00|3"}, Passages())
+        Assert.Equal(3, Convert.ToInt32(Scalar("SELECT nbrPassage FROM StatMag")))
     End Sub
 End Class
