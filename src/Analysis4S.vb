@@ -297,10 +297,10 @@ Public Class Analysis4S
 		' Removed only after every store block is inserted, highest index first, so each
 		' removal leaves the next index unchanged and _magCols matches the final layout.
 		sheet.Columns.RemoveAt(52)  'AZ
-		sheet.Columns.RemoveAt(51)  'AY
-		sheet.Columns.RemoveAt(50)  'AX
-		sheet.Columns.RemoveAt(49)  'AW
-		sheet.Columns.RemoveAt(48)  'AV
+		sheet.Columns.RemoveAt(colDef.magSaisieQteCom)  'AY
+		sheet.Columns.RemoveAt(colDef.magNbrSemStock)  'AX
+		sheet.Columns.RemoveAt(colDef.magQttStock)  'AW
+		sheet.Columns.RemoveAt(colDef.magQttVentes4DernieresSemaines)  'AV
 		_lastRow = _modelRow + 1
 	End Sub
 	Private Shared Function CompareArtInfo(item1 As artInfo, item2 As artInfo) As Integer
@@ -479,7 +479,7 @@ Public Class Analysis4S
 		' One image per model: later articles of the same model reuse the resized image. A
 		' missing file is not cached, so it is looked up again.
 		If _imageList.ContainsKey(item.idMod) Then
-			AddImage(_lastRow, 1, item.idMod)
+			AddImage(_lastRow, colDef.image, item.idMod)
 		Else
 			If String.IsNullOrEmpty(item.imageFile) Then
 				imageName = Syvoza.slCommun.cModInfo.MatchingFileName(item.model)
@@ -487,28 +487,28 @@ Public Class Analysis4S
 				imageName = Utils.ImageDirectory & "\" & item.imageFile
 			End If
 			If Not String.IsNullOrEmpty(imageName) Then
-				AddImage(_lastRow, 1, item.idMod, imageName)
+				AddImage(_lastRow, colDef.image, item.idMod, imageName)
 			End If
 		End If
 
-		sheet(_lastRow, 2).Value = item.IdArt
-		sheet(_lastRow, 3).Value = item.EAN
-		sheet(_lastRow, 4).Value = item.fourn
-		sheet(_lastRow, 5).Value = item.model
+		sheet(_lastRow, colDef.codeSyvoza).Value = item.IdArt
+		sheet(_lastRow, colDef.codeEAN).Value = item.EAN
+		sheet(_lastRow, colDef.fourn).Value = item.fourn
+		sheet(_lastRow, colDef.model).Value = item.model
 		If item.psm IsNot Nothing Then
-			sheet(_lastRow, 6).Value = item.psm.condExt
+			sheet(_lastRow, colDef.qttCondExt).Value = item.psm.condExt
 		End If
 		If item.psa IsNot Nothing Then
-			sheet(_lastRow, 7).Value = item.psa.colis
-			sheet(_lastRow, 8).Value = IIf(item.psa.arretReassort, "X", "")
+			sheet(_lastRow, colDef.nomColis).Value = item.psa.colis
+			sheet(_lastRow, colDef.arretReassort).Value = IIf(item.psa.arretReassort, "X", "")
 		End If
-		sheet(_lastRow, 9).Value = item.categ
-		sheet(_lastRow, 10).Value = item.sCat
-		sheet(_lastRow, 11).Value = item.PV
+		sheet(_lastRow, colDef.categ).Value = item.categ
+		sheet(_lastRow, colDef.sousCateg).Value = item.sCat
+		sheet(_lastRow, colDef.pv).Value = item.PV
 		' Double division: a zero dernierPA gives Infinity, or NaN when PV is also zero,
 		' instead of throwing.
-		sheet(_lastRow, 12).Value = CType(item.PV / item.dernierPA, Double)
-		sheet(_lastRow, 13).Value = item.dernierPA
+		sheet(_lastRow, colDef.marge).Value = item.PV / item.dernierPA
+		sheet(_lastRow, colDef.pa).Value = item.dernierPA
 
 		For i = 0 To 3
 			' Weeks with no positive quantity stay blank. Week i uses columns 14+2i and 15+2i,
