@@ -316,15 +316,15 @@ Public Class Analysis4S
 		Dim stocks = From s In db.StockMag Where artList.Contains(s.idArt) AndAlso _idMagList.Contains(s.idMag)
 		Select idArt = s.idArt, Qtt = s.quantite, PV = s.prixVente
 		' Stock is summed over the chosen stores, while the price is their average.
-		Dim sg = (From s In stocks Group By s.idArt Into Group Select idArt, qtt = Group.Sum(Function(x) x.Qtt), pv = Group.Average(Function(x) x.PV)).ToList
-		For Each item In sg
+		Dim stockParArt = (From s In stocks Group By s.idArt Into Group Select idArt, qtt = Group.Sum(Function(x) x.Qtt), pv = Group.Average(Function(x) x.PV)).ToList
+		For Each item In stockParArt
 			artInfoDict(item.idArt).stockMag = item.qtt
 			artInfoDict(item.idArt).PV = item.pv
 		Next
 
 		Dim stocks2 = From s In db.StockMag Where artList.Contains(s.idArt) AndAlso _idMagList.Contains(s.idMag)
-		Dim sg2 = (From s In stocks2 Select s.idMag, s.idArt, s.quantite).ToList
-		For Each item In sg2
+		Dim stockParMag = (From s In stocks2 Select s.idMag, s.idArt, s.quantite).ToList
+		For Each item In stockParMag
 			' Add throws if an article already has an entry for a store, so this must run once
 			' per article list and StockMag must have one row per article and store.
 			artInfoDict(item.idArt).magInfo.Add(item.idMag, New magData With {.qttStock = item.quantite})
@@ -354,8 +354,8 @@ Public Class Analysis4S
 
 		' If an article has several depot rows, the last one read wins.
 		Dim phyEntrepot = From s In db.StockMag Where artList.Contains(s.idArt) AndAlso s.idMag = Syvoza.slCommun.defs.gIdDepot
-		Dim sg4 = (From s In phyEntrepot Select s.idArt, s.quantite).ToList
-		For Each item In sg4
+		Dim stockEntrepotParArt = (From s In phyEntrepot Select s.idArt, s.quantite).ToList
+		For Each item In stockEntrepotParArt
 			artInfoDict(item.idArt).stockEntrepot = item.quantite
 		Next
 
@@ -371,13 +371,13 @@ Public Class Analysis4S
 										   f.type = 1 AndAlso
 										   lc.quantiteRest <> 0
 
-		Dim c3 = From x In commFournEnCoursEntrepot
+		Dim commEntrepotParArt = From x In commFournEnCoursEntrepot
 				 Group By idArt = x.lc.idArt Into Group
 				 Select idArt, qtt = Group.Sum(Function(y) y.lc.quantiteRest),
 							 derniereCom = Group.Max(Function(y) y.c.dateCom)
 
 
-		For Each item In c3.ToList
+		For Each item In commEntrepotParArt.ToList
 			artInfoDict(item.idArt).qttCommEnCoursEntrepot = item.qtt
 			artInfoDict(item.idArt).derniereCommEntrepotNonLivree = item.derniereCom
 		Next
@@ -391,12 +391,12 @@ Public Class Analysis4S
 										  f.type = 1 AndAlso
 										  lc.quantiteRest <> 0
 
-		Dim c4 = From x In commFournMagasinEnCours
+		Dim commMagasinParArt = From x In commFournMagasinEnCours
 				 Group By idArt = x.lc.idArt Into Group
 				 Select idArt, qtt = Group.Sum(Function(y) y.lc.quantiteRest),
 							 derniereCom = Group.Max(Function(y) y.c.dateCom)
 
-		For Each item In c4.ToList
+		For Each item In commMagasinParArt.ToList
 			artInfoDict(item.idArt).qttCommEnCoursMagasinFournisseur = item.qtt
 			artInfoDict(item.idArt).derniereCommMagasinFournisseurNonLivree = item.derniereCom
 		Next
@@ -411,12 +411,12 @@ Public Class Analysis4S
 													  _idMagList.Contains(c.idMag) AndAlso
 													  c.idFourn = Syvoza.slCommun.defs.gIdDepot AndAlso
 													  lc.quantiteRest <> 0
-		Dim c8 = From x In commTransfertMagasinEnCoursEntrepot
+		Dim transfertsParArt = From x In commTransfertMagasinEnCoursEntrepot
 				 Group By idArt = x.lc.idArt Into Group
 				 Select idArt, qtt = Group.Sum(Function(y) y.lc.quantiteRest),
 							 derniereCom = Group.Max(Function(y) y.c.dateCom)
 
-		For Each item In c8.ToList
+		For Each item In transfertsParArt.ToList
 			artInfoDict(item.idArt).qttCommEnCoursMagasinEntrepot = item.qtt
 			artInfoDict(item.idArt).derniereCommMagasinEntrepotNonLivree = item.derniereCom
 		Next
