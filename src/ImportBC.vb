@@ -11,15 +11,15 @@ Public Class ImportBC
     End Class
 
     Public Shared Sub Start()
-        Dim dirPath As String = Nothing
+        Dim filePath As String = Nothing
         Dim numBC As String = Nothing
 
         Dim frmStatus As New frmStatus
 
         While True
-            dirPath = cTools.GetOpenFileName("Nom du fichier de création de commandes (= numéro de bon)", "Fichier csv (*.csv)|*.csv", IO.Path.Combine(Application.StartupPath, "Data"))
-            If dirPath Is Nothing Then Return
-            numBC = IO.Path.GetFileNameWithoutExtension(dirPath)
+            filePath = cTools.GetOpenFileName("Nom du fichier de création de commandes (= numéro de bon)", "Fichier csv (*.csv)|*.csv", IO.Path.Combine(Application.StartupPath, "Data"))
+            If filePath Is Nothing Then Return
+            numBC = IO.Path.GetFileNameWithoutExtension(filePath)
             ' The file name becomes the order number stored in both numero and obs, so anything
             ' over 10 characters is refused and the user is asked again.
             If numBC.Length > 10 Then
@@ -61,7 +61,7 @@ Public Class ImportBC
              ).ToDictionary(Function(x) x.raison_sociale, Function(y) New FournInfo With {.Id = y.id, .RaisonSociale = y.raison_sociale, .Remise = y.remise, .Email = y.email})
 
             ' Encoding.Default reads the file in the system ANSI code page.
-            Using srCSV As IO.StreamReader = My.Computer.FileSystem.OpenTextFileReader(dirPath, System.Text.Encoding.Default)
+            Using srCSV As IO.StreamReader = My.Computer.FileSystem.OpenTextFileReader(filePath, System.Text.Encoding.Default)
 
                 Dim infoFourn As FournInfo
                 Dim linCount As Integer = 0
@@ -77,7 +77,7 @@ Public Class ImportBC
                                          Select New With {.idA = s.idArt, .idMg = s.idMag, .pa = a.dernierPA, .prixVente = s.prixVente}
 
                     Dim idA As Long
-                    Dim idFourn As Integer
+                    Dim idMag As Integer
                     Dim checkedCells As String()
 
                     While Not srCSV.EndOfStream
@@ -156,14 +156,14 @@ Public Class ImportBC
                                 If qte = 0 Then Continue For
                                 ' si la quantité commandée est supérieur à zéro, enregistre la ligne
 
-                                idFourn = magIds(colIdx)
+                                idMag = magIds(colIdx)
 
                                 ' etape 3 : créer le bon de commande
-                                Dim com = lstCom.FirstOrDefault(Function(x) x.idMag = idFourn AndAlso x.idFourn = infoFourn.Id)
+                                Dim com = lstCom.FirstOrDefault(Function(x) x.idMag = idMag AndAlso x.idFourn = infoFourn.Id)
                                 If com Is Nothing Then
 
                                     com = New Commande() With _
-                                         {.idMag = idFourn, _
+                                         {.idMag = idMag, _
                                           .idFourn = infoFourn.Id, _
                                           .dateCom = Now, _
                                           .dateLiv = dateLiv, _
@@ -182,7 +182,7 @@ Public Class ImportBC
                                 ' per quantity cell; an article with no stock row for the store
                                 ' leaves ligneStock Nothing and the import fails.
                                 Dim ligneStock = (From a In qArts _
-                                                  Where a.idMg = idFourn AndAlso a.idA = idA _
+                                                  Where a.idMg = idMag AndAlso a.idA = idA _
                                                   ).FirstOrDefault
 
                                 com.LigneComs.Add(New LigneCom() With {.idArt = idA, _

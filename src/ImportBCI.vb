@@ -12,13 +12,13 @@ Friend Class ImportBCI
         End If
 
         Dim sFileName As String = Nothing
-        Dim sBoxNumber As String = Nothing
+        Dim sNumBC As String = Nothing
         Do
             sFileName = cTools.GetOpenFileName("Nom du fichier de réassort", "Fichier csv (*.csv)|*.csv", System.IO.Path.Combine(Application.StartupPath, "Data"))
             If sFileName Is Nothing Then Return
-            sBoxNumber = System.IO.Path.GetFileNameWithoutExtension(sFileName)
+            sNumBC = System.IO.Path.GetFileNameWithoutExtension(sFileName)
             ' The file name becomes each order's number, so it is capped at 10 characters.
-            If sBoxNumber.Length > 10 Then
+            If sNumBC.Length > 10 Then
                 slTools.SyvozaMessage.Show("Le nom de fichier ne doit pas excéder 10 caractères car il est utilisé en tant que numéro de bon", "Création BCI")
             Else
                 Exit Do
@@ -46,7 +46,7 @@ Friend Class ImportBCI
                 Try
                     ' This query is not run here. Each FirstOrDefault on it queries the depot's
                     ' stock, which is why dictArticles caches each article once.
-                    Dim dictStock = (From St In dc.StockMag Where St.idMag = slCommun.defs.gIdDepot Select New With {.id = St.idArt, St.prixAchatMoy, St.prixVente})
+                    Dim qStock = (From St In dc.StockMag Where St.idMag = slCommun.defs.gIdDepot Select New With {.id = St.idArt, St.prixAchatMoy, St.prixVente})
 
                     Do Until sr.EndOfStream
                         'Récupération des données
@@ -76,16 +76,16 @@ Friend Class ImportBCI
                         Dim currentCmd = lListCommandes.FirstOrDefault(Function(x) x.idFourn = idFournMag)
                         If currentCmd Is Nothing Then
                             ' All orders created from this file share the same number and remark.
-                            currentCmd = New Commande With {.idMag = slCommun.defs.gIdDepot, .idFourn = idFournMag, .dateCom = Now, .dateLiv = dateLiv, .dateRegl = Now, .numero = sBoxNumber, .obs = sBoxNumber, .remise = 0, .etat = 0, .comRetro = 1}
+                            currentCmd = New Commande With {.idMag = slCommun.defs.gIdDepot, .idFourn = idFournMag, .dateCom = Now, .dateLiv = dateLiv, .dateRegl = Now, .numero = sNumBC, .obs = sNumBC, .remise = 0, .etat = 0, .comRetro = 1}
                             lListCommandes.Add(currentCmd)
                         End If
                         If Not dictArticles.ContainsKey(idArt) Then
-                            Dim x = dictStock.FirstOrDefault(Function(s) s.id = idArt)
-                            If x Is Nothing Then
+                            Dim oStock = qStock.FirstOrDefault(Function(s) s.id = idArt)
+                            If oStock Is Nothing Then
                                 slTools.SyvozaMessage.Show($"Erreur ligne {iIndexLine} code article invalide", "Création BCI")
                                 Return
                             End If
-                            dictArticles.Add(x.id, New Tuple(Of Decimal, Decimal)(x.prixAchatMoy, x.prixVente))
+                            dictArticles.Add(oStock.id, New Tuple(Of Decimal, Decimal)(oStock.prixAchatMoy, oStock.prixVente))
                         End If
                         ' Prices come from the depot stock. The sender purchase price equals the
                         ' average purchase price.
