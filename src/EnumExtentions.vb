@@ -1,13 +1,11 @@
 Module EnumExtentions
 
     Public Function ToList(type As Type) As List(Of [Enum])
-        Dim values = [Enum].GetValues(type).OfType(Of [Enum]).ToList
-        Return values
+        Return [Enum].GetValues(type).OfType(Of [Enum]).ToList
     End Function
 
     Public Function ToIntList(type As Type) As List(Of Integer)
         ' Values come sorted by magnitude, and Cast throws on enums not based on Integer.
-        Dim values = [Enum].GetValues(type).Cast(Of Integer)().ToList
-        Return values
+        Return [Enum].GetValues(type).Cast(Of Integer)().ToList
     End Function
 End Module

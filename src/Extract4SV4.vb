@@ -16,7 +16,7 @@ Imports Syvoza.slBaseGrid
 Public Class Extract4SV4
     ReadOnly _ColList As New List(Of Integer)
 
-    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGo.Click
+    Private Sub cmdGo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGo.Click
         defs.HasDateMinEntreeEntrepot = C1DateEdit1.Value IsNot Nothing
         If defs.HasDateMinEntreeEntrepot Then defs.DateMinEntreeEntrepot = CDate(C1DateEdit1.Value)
         Using dlg As New frmExtractParams

@@ -67,7 +67,7 @@ Public Class ExtractReassort
     ''' end.
     ''' </summary>
     Private _modelRow As Integer = 8
-    Private _lastRow As Integer = 9
+    Private _lastRow As Integer = FIRST_WORKING_ROW
     Private _idMagList As List(Of Integer)
     Private _idFournList As List(Of Integer)
 

@@ -14,15 +14,15 @@ Public Class FidelAnalysis
                     ' One row per ticket, so a store appears only if it has at least one ticket in
                     ' range. That keeps nbrVentes at 1 or more, so the divisions below never
                     ' divide by zero.
-                    Dim solds = (From c In dc.Caisse
-                                 Join t In dc.Ticket
-                                 On c.id Equals t.idCaisse
-                                 Join m In dc.FournMag
-                                 On c.idMag Equals m.id
-                                 Where c.date >= dateRange.StartDate And c.date <= dateRange.EndDate And mags.Contains(c.idMag)
-                                 Group By c.idMag, m.raison_sociale Into Group
-                                 Select idMag, nomMag = raison_sociale, nbrVentes = Group.Count,
-                                     nbrVentesFidel = Group.Count(Function(x) x.t.idFidel <> 0)).ToDictionary(Function(x) x.idMag, Function(y) y)
+                    Dim ventes = (From c In dc.Caisse
+                                  Join t In dc.Ticket
+                                  On c.id Equals t.idCaisse
+                                  Join m In dc.FournMag
+                                  On c.idMag Equals m.id
+                                  Where c.date >= dateRange.StartDate And c.date <= dateRange.EndDate And mags.Contains(c.idMag)
+                                  Group By c.idMag, m.raison_sociale Into Group
+                                  Select idMag, nomMag = raison_sociale, nbrVentes = Group.Count,
+                                      nbrVentesFidel = Group.Count(Function(x) x.t.idFidel <> 0)).ToDictionary(Function(x) x.idMag, Function(y) y)
                     ' New cards are grouped by the store that created them, separately from sales.
                     ' A store with cards but no tickets gets no report line.
                     Dim creas = (From cf In dc.CarteFidel
@@ -40,7 +40,7 @@ Public Class FidelAnalysis
                     Dim csvContent As New Text.StringBuilder
                     csvContent.AppendLine("Magasin;Nbr ventes;Nbr ventes fidélité;Ratio;Nbr créations;Avec mail; Avec OptIn mail; % mail avec OptIn; Avec OptIn SMS; Avec mois de naissance; Avec téléphone; Avec code postal; Fiche complète")
                     ' Lines are sorted by the share of loyalty sales, highest first.
-                    For Each kvp In solds.OrderByDescending(Function(x) x.Value.nbrVentesFidel / x.Value.nbrVentes)
+                    For Each kvp In ventes.OrderByDescending(Function(x) x.Value.nbrVentesFidel / x.Value.nbrVentes)
                         Dim s As New cStringSeparator(";")
                         s.AddElement(kvp.Value.nomMag)
                         s.AddElement(kvp.Value.nbrVentes)

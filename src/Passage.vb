@@ -90,7 +90,7 @@ Partial Public Class Passage
 
     End Sub
 
-    Protected Overridable Sub SendPropertyChanged(propertyName As [String])
+    Protected Overridable Sub SendPropertyChanged(propertyName As String)
         If ((Me.PropertyChangedEvent Is Nothing)  _
                         = False) Then
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
@@ -182,7 +182,7 @@ Partial Public Class couleur
 
     End Sub
 
-    Protected Overridable Sub SendPropertyChanged(propertyName As [String])
+    Protected Overridable Sub SendPropertyChanged(propertyName As String)
         If ((Me.PropertyChangedEvent Is Nothing)  _
                         = false) Then
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))

@@ -13,7 +13,7 @@ Public Class cImportPassages
     Public Shared Sub Process()
 
         ' Recuperation de la caisse à traiter
-        Dim lBuild As New frmExtendedMessage
+        Dim lReport As New frmExtendedMessage
         Dim lOverWrite As Boolean = True
 
         Using lContext As New dcSolrenexDataContext(gDBConfigMgr.cxString)
@@ -60,7 +60,7 @@ Public Class cImportPassages
                         Dim lError As String = ""
                         Dim lfile As String = BuildFileName(lCaisse, lError)
                         If lfile Is Nothing Then
-                            lBuild.AddLine(lError, frmExtendedMessage.MessageLevel.Warning)
+                            lReport.AddLine(lError, frmExtendedMessage.MessageLevel.Warning)
                             ' A missing file stops the whole run; tills after this one are not
                             ' processed, but the report is still shown.
                             Exit For
@@ -68,11 +68,11 @@ Public Class cImportPassages
                             ' import passages
                             Dim lTrace As String = RecordFile(lCaisse, lfile)
                             If lTrace Is Nothing Then
-                                lBuild.AddLine($"ajout des passages du {lCaisse.date} pour le magasin {lMagName}",
-                                               frmExtendedMessage.MessageLevel.Normal)
+                                lReport.AddLine($"ajout des passages du {lCaisse.date} pour le magasin {lMagName}",
+                                                frmExtendedMessage.MessageLevel.Normal)
 
                             Else
-                                lBuild.AddLine(lTrace, frmExtendedMessage.MessageLevel.Warning)
+                                lReport.AddLine(lTrace, frmExtendedMessage.MessageLevel.Warning)
                             End If
 
                             ' Runs even after a read error, so the statistic takes whatever rows
@@ -85,7 +85,7 @@ Public Class cImportPassages
             End Using
         End Using
 
-        lBuild.ShowDialog("Integration compteurs de passage", "Résultat de l'opération")
+        lReport.ShowDialog("Integration compteurs de passage", "Résultat de l'opération")
 
     End Sub
 
@@ -208,16 +208,15 @@ Public Class cImportPassages
 
     Private Shared Sub UpdateStatMag(aCaisse As Caisse)
         Dim pendingStat As StatMag
-        Dim pendingCaisse As Caisse = aCaisse
 
         Using lcontext As New dcSolrenexDataContext(gDBConfigMgr.cxString)
             ' The cast to Integer? makes Sum return Nothing rather than throw when there are no
             ' rows, which then becomes 0.
             Dim nbrPassage As Integer = (From p In lcontext.Passages
-                            Where p.idCaisse = pendingCaisse.id
+                            Where p.idCaisse = aCaisse.id
                             Select CType(p.cnt, Integer?)).Sum.GetValueOrDefault
             pendingStat = (From sm In lcontext.StatMags
-                            Where sm.idmag = pendingCaisse.idMag AndAlso sm.date = pendingCaisse.date).FirstOrDefault
+                            Where sm.idmag = aCaisse.idMag AndAlso sm.date = aCaisse.date).FirstOrDefault
             ' Only an existing statistic row for this shop and date is updated; none is created.
             If pendingStat IsNot Nothing Then
                 pendingStat.nbrPassage = nbrPassage
